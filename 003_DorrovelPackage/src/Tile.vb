@@ -1,0 +1,52 @@
+Imports System.IO
+Imports Microsoft.VisualBasic.FileIO.FileSystem
+Imports System.Reflection
+Imports System.Runtime.Serialization.Formatters.Binary
+
+Public Class Tile
+    <Serializable()> Private Structure FileInfo
+        Dim Name As String
+        Dim Size As Integer
+        Dim Path As String
+        Dim Data() As Byte
+    End Structure
+    <Serializable()> Private Structure Package
+        Dim Files As List(Of FileInfo)
+    End Structure
+    Private Shared BF As New BinaryFormatter
+    Private Shared Path As String = GetFileInfo(Assembly.GetExecutingAssembly.Location).DirectoryName
+
+    Public Shared Sub Pack(ByVal Folder As String)
+        If Directory.Exists(Folder) Then
+            Dim TileInfo As Package = Nothing
+            Dim MStream As New MemoryStream
+            TileInfo.Files = New List(Of FileInfo)
+            For x As Integer = 0 To GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories).Count - 1
+                Dim A As New FileInfo With {.Name = GetFileInfo(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x)).Name, .Size = GetFileInfo(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x)).Length}
+                Dim AS2 As New FileStream(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x), IO.FileMode.Open, FileAccess.Read, FileShare.Read)
+                Dim BReader As New BinaryReader(AS2)
+                A.Path = GetRelativePath(GetDirectoryInfo("./" & Folder).FullName, GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x))
+                A.Data = BReader.ReadBytes(A.Size)
+                BReader.Close()
+                TileInfo.Files.Add(A)
+            Next
+            BF.Serialize(MStream, TileInfo)
+            My.Computer.FileSystem.WriteAllBytes(GetDirectoryInfo(Folder).Name & ".tile", MStream.GetBuffer, False)
+        End If
+    End Sub
+    Public Shared Sub UnPack(ByVal File As String)
+        Dim TileInfo As Package = Nothing
+        Dim ByteData As Byte() = My.Computer.FileSystem.ReadAllBytes(File)
+        TileInfo = CType(BF.Deserialize(New MemoryStream(ByteData)), Package)
+        For x As Integer = 0 To TileInfo.Files.Count - 1
+            If Not DirectoryExists(GetFileInfo(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path).DirectoryName) Then CreateDirectory(GetFileInfo(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path).DirectoryName)
+            Dim AS2 As New FileStream(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path, FileMode.Create)
+            AS2.Write(TileInfo.Files(x).Data, 0, TileInfo.Files(x).Size)
+            AS2.Close()
+        Next
+    End Sub
+    Private Shared Function GetRelativePath(ByVal RelativeTo As String, ByVal File As String) As String
+        If InStr(RelativeTo, File) = 0 Then Return Right(File, File.Length - RelativeTo.Length)
+        Return ""
+    End Function
+End Class
