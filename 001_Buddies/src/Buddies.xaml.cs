@@ -15,7 +15,7 @@ namespace Buddies
     /// </summary>
     public partial class Buddies : UserControl
     {
-        MessengerClass msn;
+        MessengerClass msn = new MessengerClass();
 
         private delegate void LoadDelegate();
         private delegate void ContactStatusChangedDelegate(IMessengerContact contact);
@@ -31,6 +31,8 @@ namespace Buddies
         public Buddies()
         {
             InitializeComponent();
+            msn.OnMyStatusChange += msn_OnMyStatusChange;
+            msn.OnContactStatusChange += msn_OnContactStatusChange;
         }
 
         void msn_OnMyStatusChange(int hr, MISTATUS mMyStatus)
@@ -153,7 +155,7 @@ namespace Buddies
             }
         }
 
-        void LoadContacts()
+        public void Load()
         {
             if (msn.MyStatus == MISTATUS.MISTATUS_OFFLINE)
             {
