@@ -1,8 +1,3 @@
-Imports System.Windows
-Imports System.Windows.Controls
-Imports System.Windows.Input
-Imports System.Windows.Media
-
 ''' <summary>
 ''' What every tile derives from. The bar creates the tile, tells it its side, shows what Load returns
 ''' under Caption, and calls the overridable members from its menus and clicks.
@@ -28,11 +23,12 @@ Public MustInherit Class BaseTile
     Public MustOverride Function Load() As UserControl
 
     ''' <summary>
-    ''' Shows FlyoutContent in a borderless window beside the bar, at the height of the pointer;
-    ''' the window closes when it loses focus.
+    ''' Shows FlyoutContent, if the tile has one, in a borderless window beside the bar, at the height
+    ''' of the pointer; the window closes when it loses focus.
     ''' </summary>
     Public Overridable Sub ShowFlyout()
         CloseFlyout()
+        If FlyoutContent Is Nothing Then Return
         Dim bar As Window = Application.Current.MainWindow
         Flyout = New Window With {.WindowStyle = WindowStyle.None, .ResizeMode = ResizeMode.NoResize, .ShowInTaskbar = False,
                                   .Topmost = True, .SizeToContent = SizeToContent.WidthAndHeight, .Content = FlyoutContent}
