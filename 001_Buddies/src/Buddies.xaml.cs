@@ -56,8 +56,9 @@ namespace Buddies
                     OnlineList.Dispatcher.Invoke(new ContactStatusChangedDelegate(MoveToOffline), contact);
                 }
                 
-                // A contact that was Offline before this event is moved back to the online list.
-                if (mStatus == MISTATUS.MISTATUS_OFFLINE)
+                // A contact that was Offline or Unknown before this event and is neither now is moved
+                // back to the online list.
+                if ((mStatus == MISTATUS.MISTATUS_OFFLINE || mStatus == MISTATUS.MISTATUS_UNKNOWN) && contact.Status != MISTATUS.MISTATUS_OFFLINE && contact.Status != MISTATUS.MISTATUS_UNKNOWN)
                 {
                     OfflineList.Dispatcher.Invoke(new ContactStatusChangedDelegate(MoveToOnline), contact);
                 }
@@ -106,6 +107,11 @@ namespace Buddies
                 {
                     OnlineList.Children.Remove(item);
                     OfflineList.Children.Add(item);
+
+                    if (OnlineList.Children.Count > 0)
+                    {
+                        SetHeight(OnlineList.Children.Count * 25);
+                    }
                     break;
                 }
             }
@@ -114,8 +120,8 @@ namespace Buddies
         void ChangeStatusIcon(IMessengerContact contact)
         {
             UIElementCollection panel;
-            // Unknown is not Offline, so an Unknown contact is looked up in the online list.
-            if (contact.Status == MISTATUS.MISTATUS_OFFLINE)
+            // An Unknown contact has been moved to the offline list, so it is looked up there.
+            if (contact.Status == MISTATUS.MISTATUS_OFFLINE || contact.Status == MISTATUS.MISTATUS_UNKNOWN)
             {
                 panel = OfflineList.Children;
             }

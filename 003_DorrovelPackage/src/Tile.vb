@@ -1,6 +1,7 @@
 Imports System.IO
 Imports Microsoft.VisualBasic.FileIO.FileSystem
 Imports System.Reflection
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 
 Public Class Tile
@@ -13,7 +14,18 @@ Public Class Tile
     <Serializable()> Private Structure Package
         Dim Files As List(Of FileInfo)
     End Structure
-    Private Shared BF As New BinaryFormatter
+    ''' <summary>
+    ''' Lets a package hold only its own structures, so unpacking a file creates no other type.
+    ''' </summary>
+    Private Class PackageBinder
+        Inherits SerializationBinder
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim T As Type = Type.GetType(typeName & ", " & assemblyName)
+            If T Is GetType(Package) OrElse T Is GetType(FileInfo) OrElse T Is GetType(List(Of FileInfo)) Then Return T
+            Throw New SerializationException(typeName & " is not part of a tile package.")
+        End Function
+    End Class
+    Private Shared BF As New BinaryFormatter With {.Binder = New PackageBinder}
     Private Shared Path As String = GetFileInfo(Assembly.GetExecutingAssembly.Location).DirectoryName
 
     Public Shared Sub Pack(ByVal Folder As String)
@@ -25,13 +37,13 @@ Public Class Tile
                 Dim A As New FileInfo With {.Name = GetFileInfo(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x)).Name, .Size = GetFileInfo(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x)).Length}
                 Dim AS2 As New FileStream(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x), IO.FileMode.Open, FileAccess.Read, FileShare.Read)
                 Dim BReader As New BinaryReader(AS2)
-                A.Path = GetRelativePath(GetDirectoryInfo("./" & Folder).FullName, GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x))
+                A.Path = GetRelativePath(GetDirectoryInfo(Folder).FullName, GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x))
                 A.Data = BReader.ReadBytes(A.Size)
                 BReader.Close()
                 TileInfo.Files.Add(A)
             Next
             BF.Serialize(MStream, TileInfo)
-            My.Computer.FileSystem.WriteAllBytes(GetDirectoryInfo(Folder).Name & ".tile", MStream.GetBuffer, False)
+            My.Computer.FileSystem.WriteAllBytes(GetDirectoryInfo(Folder).Name & ".tile", MStream.ToArray, False)
         End If
     End Sub
     Public Shared Sub UnPack(ByVal File As String)
@@ -39,6 +51,7 @@ Public Class Tile
         Dim ByteData As Byte() = My.Computer.FileSystem.ReadAllBytes(File)
         TileInfo = CType(BF.Deserialize(New MemoryStream(ByteData)), Package)
         For x As Integer = 0 To TileInfo.Files.Count - 1
+            If Not IO.Path.GetFullPath(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path).StartsWith(IO.Path.GetFullPath(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & "\"), StringComparison.OrdinalIgnoreCase) Then Throw New IOException(TileInfo.Files(x).Path & " lies outside the tile's folder.")
             If Not DirectoryExists(GetFileInfo(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path).DirectoryName) Then CreateDirectory(GetFileInfo(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path).DirectoryName)
             Dim AS2 As New FileStream(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path, FileMode.Create)
             AS2.Write(TileInfo.Files(x).Data, 0, TileInfo.Files(x).Size)

@@ -5,8 +5,10 @@ Imports Xunit
 Public Class TileTests
     Private ReadOnly Work As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
 
-    <Fact>
-    Public Sub PackThenUnPackRestoresEveryFileUnderLibrary()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub PackThenUnPackRestoresEveryFileUnderLibrary(ByVal absolute As Boolean)
         Dim name As String = "Tile" & Path.GetRandomFileName().Replace(".", "")
         Dim source As String = Path.Combine(Work, name)
         Directory.CreateDirectory(Path.Combine(source, "sub", "deeper"))
@@ -18,7 +20,7 @@ Public Class TileTests
         File.WriteAllText(Path.Combine(source, name & ".dll"), "top")
 
         Directory.SetCurrentDirectory(Work)
-        Tile.Pack(name)
+        Tile.Pack(If(absolute, source, name))
         Assert.True(File.Exists(Path.Combine(Work, name & ".tile")))
         Directory.Delete(source, True)
         Tile.UnPack(Path.Combine(Work, name & ".tile"))

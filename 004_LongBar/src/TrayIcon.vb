@@ -73,13 +73,13 @@ Public Class TrayIcon
     End Sub
 
     ''' <summary>
-    ''' Clears both flags and removes the icon at once, with no shrink animation and no UnloadTile
-    ''' call.
+    ''' Clears both flags and removes the icon through Remove, whose completion handler unloads the
+    ''' tile and hides an empty tray.
     ''' </summary>
     Private Sub CloseItem_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles CloseItem.Click
         par.Tiles(ind).Info.IsLoaded = False
         par.Tiles(ind).Info.IsTrayed = False
-        par.Tray.Children.Remove(Me)
+        Remove()
     End Sub
 
     Private Sub anim_Completed(ByVal sender As Object, ByVal e As System.EventArgs) Handles anim.Completed
