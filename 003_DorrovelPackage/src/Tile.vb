@@ -34,28 +34,26 @@ Public Class Tile
             Dim MStream As New MemoryStream
             TileInfo.Files = New List(Of FileInfo)
             For x As Integer = 0 To GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories).Count - 1
-                Dim A As New FileInfo With {.Name = GetFileInfo(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x)).Name, .Size = GetFileInfo(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x)).Length}
-                Dim AS2 As New FileStream(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x), IO.FileMode.Open, FileAccess.Read, FileShare.Read)
-                Dim BReader As New BinaryReader(AS2)
-                A.Path = GetRelativePath(GetDirectoryInfo(Folder).FullName, GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x))
-                A.Data = BReader.ReadBytes(A.Size)
+                Dim Entry As New FileInfo With {.Name = GetFileInfo(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x)).Name, .Size = GetFileInfo(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x)).Length}
+                Dim FStream As New FileStream(GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x), IO.FileMode.Open, FileAccess.Read, FileShare.Read)
+                Dim BReader As New BinaryReader(FStream)
+                Entry.Path = GetRelativePath(GetDirectoryInfo(Folder).FullName, GetFiles(Folder, FileIO.SearchOption.SearchAllSubDirectories)(x))
+                Entry.Data = BReader.ReadBytes(Entry.Size)
                 BReader.Close()
-                TileInfo.Files.Add(A)
+                TileInfo.Files.Add(Entry)
             Next
             BF.Serialize(MStream, TileInfo)
             My.Computer.FileSystem.WriteAllBytes(GetDirectoryInfo(Folder).Name & ".tile", MStream.ToArray, False)
         End If
     End Sub
     Public Shared Sub UnPack(ByVal File As String)
-        Dim TileInfo As Package = Nothing
-        Dim ByteData As Byte() = My.Computer.FileSystem.ReadAllBytes(File)
-        TileInfo = CType(BF.Deserialize(New MemoryStream(ByteData)), Package)
+        Dim TileInfo As Package = CType(BF.Deserialize(New MemoryStream(My.Computer.FileSystem.ReadAllBytes(File))), Package)
         For x As Integer = 0 To TileInfo.Files.Count - 1
             If Not IO.Path.GetFullPath(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path).StartsWith(IO.Path.GetFullPath(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & "\"), StringComparison.OrdinalIgnoreCase) Then Throw New IOException(TileInfo.Files(x).Path & " lies outside the tile's folder.")
             If Not DirectoryExists(GetFileInfo(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path).DirectoryName) Then CreateDirectory(GetFileInfo(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path).DirectoryName)
-            Dim AS2 As New FileStream(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path, FileMode.Create)
-            AS2.Write(TileInfo.Files(x).Data, 0, TileInfo.Files(x).Size)
-            AS2.Close()
+            Dim FStream As New FileStream(Path & "\Library\" & Left(GetFileInfo(File).Name, GetFileInfo(File).Name.Length - 5) & TileInfo.Files(x).Path, FileMode.Create)
+            FStream.Write(TileInfo.Files(x).Data, 0, TileInfo.Files(x).Size)
+            FStream.Close()
         Next
     End Sub
     Private Shared Function GetRelativePath(ByVal RelativeTo As String, ByVal File As String) As String
