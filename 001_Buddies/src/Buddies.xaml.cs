@@ -42,23 +42,21 @@ namespace Buddies
             ContactList.Dispatcher.Invoke(new LoadDelegate(Load), null);
         }
 
-        void msn_OnContactStatusChange(object pMContact, MISTATUS mStatus)
+        void msn_OnContactStatusChange(object pMContact, MISTATUS previousStatus)
         {
             try
             {
                 IMessengerContact contact = (IMessengerContact)pMContact;
 
-                // mStatus is treated as the previous status and contact.Status as the current one.
-                // A change from anything into Offline or Unknown moves the item to the offline
-                // list.
-                if ((mStatus != MISTATUS.MISTATUS_OFFLINE && contact.Status == MISTATUS.MISTATUS_OFFLINE) || (mStatus != MISTATUS.MISTATUS_UNKNOWN && contact.Status == MISTATUS.MISTATUS_UNKNOWN))
+                // A change from anything into Offline or Unknown moves the item to the offline list.
+                if ((previousStatus != MISTATUS.MISTATUS_OFFLINE && contact.Status == MISTATUS.MISTATUS_OFFLINE) || (previousStatus != MISTATUS.MISTATUS_UNKNOWN && contact.Status == MISTATUS.MISTATUS_UNKNOWN))
                 {
                     OnlineList.Dispatcher.Invoke(new ContactStatusChangedDelegate(MoveToOffline), contact);
                 }
                 
                 // A contact that was Offline or Unknown before this event and is neither now is moved
                 // back to the online list.
-                if ((mStatus == MISTATUS.MISTATUS_OFFLINE || mStatus == MISTATUS.MISTATUS_UNKNOWN) && contact.Status != MISTATUS.MISTATUS_OFFLINE && contact.Status != MISTATUS.MISTATUS_UNKNOWN)
+                if ((previousStatus == MISTATUS.MISTATUS_OFFLINE || previousStatus == MISTATUS.MISTATUS_UNKNOWN) && contact.Status != MISTATUS.MISTATUS_OFFLINE && contact.Status != MISTATUS.MISTATUS_UNKNOWN)
                 {
                     OfflineList.Dispatcher.Invoke(new ContactStatusChangedDelegate(MoveToOnline), contact);
                 }
